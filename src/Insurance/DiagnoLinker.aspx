@@ -1,4 +1,4 @@
-<%@ Page Title="" Language="VB" MasterPageFile="~/Insurance/InsHome.master" AutoEventWireup="false" CodeFile="DiagnoLinker.aspx.vb" Inherits="Insurance_DiagnoLinker" EnableEventValidation="false" %>
+<%@ Page Title="" Language="VB" MasterPageFile="~/Insurance/InsHome.master" AutoEventWireup="false" CodeBehind="DiagnoLinker.aspx.vb" Inherits="Insurance_DiagnoLinker" EnableEventValidation="false" %>
 
 <asp:Content ID="Content1" ContentPlaceHolderID="Masterhead" runat="Server">
 

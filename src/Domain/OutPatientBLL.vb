@@ -1,0 +1,5 @@
+Namespace Cylaza.Mediware.CAS.Domain
+    ' Out-patient bills; the bill review page only creates it.
+    Public Class OutPatientBLL
+    End Class
+End Namespace
