@@ -42,7 +42,7 @@ case "${1:-start}" in
         wait ;;
     test)
         start_site
-        for i in $(seq 1 60); do curl -s -o /dev/null "$SITE_URL/Login.aspx" && break; sleep 1; done
+        for i in $(seq 1 60); do curl -sf -o /dev/null "$SITE_URL/Login.aspx" && break; sleep 1; done
         dotnet test tests/App.Tests.vbproj ;;
     *)
         echo "usage: ./run.sh [start|test]"; exit 2 ;;
