@@ -18,7 +18,7 @@ Public Class GenFunction
         Dim folder As String = Convert.ToString(AppDomain.CurrentDomain.GetData("DataDirectory"))
         If folder = "" Then folder = AppDomain.CurrentDomain.BaseDirectory
         Dim line As String = Date.Now.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) + " " + message
-        If ex IsNot Nothing Then line += " | " + ex.ToString()
+        If ex IsNot Nothing Then line += " | " + ex.ToString().Replace(Environment.NewLine, " ")
         If str1 <> "" Then line += " | " + str1
         If str2 <> "" Then line += " | " + str2
         File.AppendAllText(Path.Combine(folder, "ErrorLog.txt"), line + Environment.NewLine)
