@@ -9,7 +9,7 @@ FASTCGI_PORT=$((PORT + 1))
 export SITE_URL="http://127.0.0.1:$PORT"
 
 install() {
-    local packages="mono-devel mono-fastcgi-server4 libmono-sqlite4.0-cil libmono-system-web4.0-cil nginx-light libjs-jquery sqlite3 curl"
+    local packages="mono-devel mono-fastcgi-server4 libmono-sqlite4.0-cil libmono-system-web4.0-cil nginx-light libjs-jquery libjs-jquery-ui sqlite3 curl"
     local missing="" p
     for p in $packages; do dpkg -s "$p" >/dev/null 2>&1 || missing="$missing $p"; done
     if [ -n "$missing" ]; then

@@ -93,8 +93,18 @@
     $(document).on('click', '#btnPrevPage', function () { goToPage(-1); });
     $(document).on('click', '#btnNextPage', function () { goToPage(1); });
 
-    $(function () {
-        Sys.WebForms.PageRequestManager.getInstance().add_endRequest(showPager);
+    // A calendar on Date From and Date To, in the page's dd/MM/yyyy. Each refresh of UpdatePanel1 replaces both boxes.
+    function attachDatePickers() {
+        $(prefix + 'txtDateFrom, ' + prefix + 'txtDateTo').datepicker({ dateFormat: 'dd/mm/yy' });
+    }
+
+    function afterRefresh() {
         showPager();
+        attachDatePickers();
+    }
+
+    $(function () {
+        Sys.WebForms.PageRequestManager.getInstance().add_endRequest(afterRefresh);
+        afterRefresh();
     });
 })();
