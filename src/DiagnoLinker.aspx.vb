@@ -36,6 +36,7 @@ Inherits System.Web.UI.Page
     Public Shared Function SaveAudit(ByVal paramData As Dictionary(Of String, String)) As String
         Dim _OPBillDao As New Cylaza.Mediware.CAS.Domain.OutPatientBLL
         Dim status As Boolean = Nothing
+        Dim allSaved As Boolean = True
         Dim _genFun As New GenFunction
         Dim _DiagnoLinkBLL As New Cylaza.Mediware.CAS.Domain.DiagnoLinkBLL
         Try
@@ -55,9 +56,10 @@ Inherits System.Web.UI.Page
                 For i = 0 To slnoarr.Length - 2
                     status = False
                     status = _DiagnoLinkBLL.SaveAudit(slnoarr(i), "OP", ModuleArr(i), topuparr(i), strUsCode)
+                    allSaved = allSaved And status
                 Next
 
-                If (status = True) Then
+                If (status = True And allSaved = True) Then
                     Return "Data saved"
                 End If
 
@@ -76,9 +78,10 @@ Inherits System.Web.UI.Page
                 For i = 0 To slnoarr.Length - 2
                     status = False
                     status = _DiagnoLinkBLL.SaveAudit(slnoarr(i), "PBL", ModuleArr(i), topuparr(i), strUsCode)
+                    allSaved = allSaved And status
                 Next
 
-                If (status = True) Then
+                If (status = True And allSaved = True) Then
                     Return "Data saved"
                 End If
             Else 'ip
@@ -95,9 +98,10 @@ Inherits System.Web.UI.Page
                 For i = 0 To slnoarr.Length - 2
                     status = False
                     status = _DiagnoLinkBLL.SaveAudit(slnoarr(i), "IP", "", topuparr(i), strUsCode)
+                    allSaved = allSaved And status
                 Next
 
-                If (status = True) Then
+                If (status = True And allSaved = True) Then
                     Return "Data saved"
                 End If
             End If
@@ -112,6 +116,7 @@ Inherits System.Web.UI.Page
     Public Shared Function SaveReview(ByVal paramData As Dictionary(Of String, String)) As String
         Dim _OPBillDao As New Cylaza.Mediware.CAS.Domain.OutPatientBLL
         Dim status As Boolean = Nothing
+        Dim allSaved As Boolean = True
         Dim _genFun As New GenFunction
         Dim _DiagnoLinkBLL As New Cylaza.Mediware.CAS.Domain.DiagnoLinkBLL
         Dim _DiagnosisBLL As New Cylaza.Mediware.CAS.Domain.DiagnosisBLL
@@ -143,12 +148,13 @@ Inherits System.Web.UI.Page
                     status = False
                     If (icd(i) <> "") Then
                         status = _DiagnoLinkBLL.SaveConfirmReview(ModuleArr(i), slnoarr(i), strPage, "OP", topuparr(i), strUsCode)
+                        allSaved = allSaved And status
                     Else
                         strAllMarked = "Some bills cannot confirmed, Icd missing..."
                     End If
                 Next
                 If (strAllMarked = "") Then
-                    If (status = True) Then
+                    If (status = True And allSaved = True) Then
                         Return "Data saved"
                     End If
                 Else
@@ -167,12 +173,13 @@ Inherits System.Web.UI.Page
                     status = False
                     If (icd(i) <> "") Then
                         status = _DiagnoLinkBLL.SaveConfirmReview(ModuleArr(i), slnoarr(i), strPage, "PBL", topuparr(i), strUsCode)
+                        allSaved = allSaved And status
                     Else
                         strAllMarked = "Some bills cannot confirmed, Icd missing..."
                     End If
                 Next
                 If (strAllMarked = "") Then
-                    If (status = True) Then
+                    If (status = True And allSaved = True) Then
                         Return "Data saved"
                     End If
                 Else
@@ -189,12 +196,13 @@ Inherits System.Web.UI.Page
                     status = False
                     If (icd(i) <> "") Then
                         status = _DiagnoLinkBLL.SaveConfirmReview("", slnoarr(i), strPage, "IP", topuparr(i), strUsCode)
+                        allSaved = allSaved And status
                     Else
                         strAllMarked = "Some bills cannot confirmed, Icd missing..."
                     End If
                 Next
                 If (strAllMarked = "") Then
-                    If (status = True) Then
+                    If (status = True And allSaved = True) Then
                         Return "Data saved"
                     End If
                 Else
@@ -327,8 +335,8 @@ Inherits System.Web.UI.Page
                 If (_dtOpBillDetails.Rows.Count > 0) Then
                     RunScript("$('#DoctorContentPlaceHolder_btnconfirm').css('display','block');", False)
                     RunScript("$('#DoctorContentPlaceHolder_btnconfirm').css('display','block');", True)
-                    RunScript("$('#DoctorContentPlaceHolder_btnconfirm').value('Confirm 2nd review');", True)
-                    RunScript("$('#DoctorContentPlaceHolder_btnconfirm').title('Confirm 2nd review');", True)
+                    RunScript("$('#DoctorContentPlaceHolder_btnconfirm').val('Confirm 2nd review');", True)
+                    RunScript("$('#DoctorContentPlaceHolder_btnconfirm').attr('title','Confirm 2nd review');", True)
                 End If
             End If
             If ((Request("Page")) = "Auditing") Then
@@ -396,11 +404,12 @@ Inherits System.Web.UI.Page
 
             If (_dtOpBillDetails.Rows.Count > 0) Then
                 Dim size As Integer = Val(hdnPaginateSize.Value)
-                If (size > _dtOpBillDetails.Rows.Count) Then
+                If (size > _dtOpBillDetails.Rows.Count Or size < 1) Then
                     size = _dtOpBillDetails.Rows.Count
                 End If
 
                 hdnPageCount.Value = Math.Ceiling(_dtOpBillDetails.Rows.Count / size).ToString()
+                If (Val(hdnSelectedPage.Value) > Val(hdnPageCount.Value)) Then hdnSelectedPage.Value = hdnPageCount.Value
 
                 Dim _dtBillDetails As DataTable = (From row In _dtOpBillDetails Skip (Val(hdnSelectedPage.Value) - 1) * size Take size).CopyToDataTable
                 _dtOpBillDetails.Clear()
@@ -439,11 +448,11 @@ Inherits System.Web.UI.Page
 
                     _message.AppendLine("<input type='hidden' id='hdnOPBillDate' value='" + _dr("BILLDATE").ToString() + "' />")
                     _message.AppendLine("<input type='hidden' id='hdnOPBillNo' value='" & _dr("BILLNO") & "' />")
-                    _message.AppendLine("<input type='hidden' id='hdnOPDoctor' value='" & _dr("Doc_Name") & "' />")
+                    _message.AppendLine("<input type='hidden' id='hdnOPDoctor' value='" & HttpUtility.HtmlEncode(_dr("Doc_Name")) & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnOPDoCode' value='" & _dr("DO_CODE") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnOPPatientNo' value='" & _dr("PT_NO") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnOPSal' value='" & _dr("Sal") & "' />")
-                    _message.AppendLine("<input type='hidden' id='hdnOPName' value='" & _dr("PTC_PTNAME") & "' />")
+                    _message.AppendLine("<input type='hidden' id='hdnOPName' value='" & HttpUtility.HtmlEncode(_dr("PTC_PTNAME")) & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnOPGender' value='" & _dr("GENDER") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnOPAge' value='" & _dr("AGE") & "' />")
 
@@ -478,12 +487,12 @@ Inherits System.Web.UI.Page
                         Dim blnfrom As Boolean = _genFun.ConvertToDate(_dr("BILLDATE"), _dtBillDate, "dd/MM/yyyy hh:mm:ss tt")
                         _message.AppendLine("<td style='width:8%' class='content'>" + _genFun.GetDateString(_dtBillDate, "dd/MM/yyyy") + "</td>")
                     Else
-                        _message.AppendLine("<td style='width:8%' class='content'>""</td>")
+                        _message.AppendLine("<td style='width:8%' class='content'></td>")
                     End If
 
                     _message.AppendLine("<td style='width:5%;font-weight:bold;padding-left:5px;' class='content'>" & _dr("BILLNO") & "</td>")
 
-                    _message.AppendLine("<td style='width:9%;text-overflow: ellipsis;max-width: 150px;' class='content' title='Dr." & _dr("Doc_Name") & "'>Dr. " & _dr("Doc_Name") & "</td>")
+                    _message.AppendLine("<td style='width:9%;text-overflow: ellipsis;max-width: 150px;' class='content' title='Dr." & HttpUtility.HtmlEncode(_dr("Doc_Name")) & "'>Dr. " & HttpUtility.HtmlEncode(_dr("Doc_Name")) & "</td>")
 
                     _message.AppendLine("<td style='display:none'>" & _dr("DO_CODE") & "</td>")
                     _message.AppendLine("<td style='display:none'>" & _dr("VSC_SLNO") & "</td>")
@@ -498,13 +507,13 @@ Inherits System.Web.UI.Page
                     _message.AppendLine("<td style='width:6%;font-weight:bold;' class='content'>" & _dr("PT_NO") & "</td>")
                     _message.AppendLine("<td style='width:0%;display:none' class='content'>" & _dr("Sal") & "</td>")
 
-                    _message.AppendLine("<td style='width:12%;font-weight:bold;text-overflow: ellipsis;max-width: 150px;' class='contentval' title=" & _dr("PTC_PTNAME") & ">" & sImageProfile + " " + IIf(_dr("Sal") = ".", "", _dr("Sal")) + " " + _dr("PTC_PTNAME"))
+                    _message.AppendLine("<td style='width:12%;font-weight:bold;text-overflow: ellipsis;max-width: 150px;' class='contentval' title='" & HttpUtility.HtmlEncode(_dr("PTC_PTNAME")) & "'>" & sImageProfile + " " + IIf(_dr("Sal") = ".", "", _dr("Sal")) + " " + HttpUtility.HtmlEncode(_dr("PTC_PTNAME")))
                     Dim Ptype As Object = IIf(IsDBNull(_dr("ptype")) = True, "", _dr("ptype"))
                     _message.AppendLine("</td>")
 
                     _message.AppendLine("<td style='width:0%;display:none' class='content'>" & _dr("GENDER") & "</td>")
                     _message.AppendLine("<td style='width:6%' class='content'>" & _strAge + " " + "/" + " " + _dr("GENDER") & "</td>")
-                    _message.AppendLine("<td style='width:8%;padding-left:3px;text-overflow: ellipsis;max-width: 150px;' class='content' title=" + icd1 + ">" & icd1 & "</td>")
+                    _message.AppendLine("<td style='width:8%;padding-left:3px;text-overflow: ellipsis;max-width: 150px;' class='content' title='" + icd1 + "'>" & icd1 & "</td>")
                     _message.AppendLine("<td style='width:5%' class='content'>" & _dr("MODULE") & "</td>")
                     _message.AppendLine("<td style='width:3%;display:none'><img id='imgOPRemarksEntry' title='Remarks' src='../img/remarks.png' width='15px' height='15px'/></td>")
 
@@ -578,9 +587,9 @@ Inherits System.Web.UI.Page
                     ' -------------------Target----Audit--------------'
                     If ((Request("Page")) = "Auditing" Or (Request("Page")) = "SecReview") Then
                         If (_dr("AUDITS") = "N") Then
-                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("MODULENO") & " data-name=" & _dr("moduleName") & " data-topup=" & _dr("TOPUPBILL") & " data-icd=" & icd1 & "></input></td>")
+                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("MODULENO") & " data-name=" & _dr("moduleName") & " data-topup=" & _dr("TOPUPBILL") & " data-icd='" & icd1 & "'></input></td>")
                         Else
-                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("MODULENO") & " data-name=" & _dr("moduleName") & " data-topup=" & _dr("TOPUPBILL") & " data-icd=" & icd1 & " checked ></input></td>")
+                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("MODULENO") & " data-name=" & _dr("moduleName") & " data-topup=" & _dr("TOPUPBILL") & " data-icd='" & icd1 & "' checked ></input></td>")
                         End If
 
 
@@ -762,8 +771,8 @@ Inherits System.Web.UI.Page
                 If (_dtIPBillDetails.Rows.Count > 0) Then
                     RunScript("$('#DoctorContentPlaceHolder_btnconfirm').css('display','block');", False)
                     RunScript("$('#DoctorContentPlaceHolder_btnconfirm').css('display','block');", True)
-                    RunScript("$('#DoctorContentPlaceHolder_btnconfirm').value('Confirm 2nd review');", True)
-                    RunScript("$('#DoctorContentPlaceHolder_btnconfirm').title('Confirm 2nd review');", True)
+                    RunScript("$('#DoctorContentPlaceHolder_btnconfirm').val('Confirm 2nd review');", True)
+                    RunScript("$('#DoctorContentPlaceHolder_btnconfirm').attr('title','Confirm 2nd review');", True)
                 End If
             End If
             If ((Request("Page")) = "Auditing") Then
@@ -840,11 +849,12 @@ Inherits System.Web.UI.Page
             End If
             If (_dtIPBillDetails.Rows.Count > 0) Then
                 Dim size As Integer = Val(hdnPaginateSize.Value)
-                If (size > _dtIPBillDetails.Rows.Count) Then
+                If (size > _dtIPBillDetails.Rows.Count Or size < 1) Then
                     size = _dtIPBillDetails.Rows.Count
                 End If
 
                 hdnPageCount.Value = Math.Ceiling(_dtIPBillDetails.Rows.Count / size).ToString()
+                If (Val(hdnSelectedPage.Value) > Val(hdnPageCount.Value)) Then hdnSelectedPage.Value = hdnPageCount.Value
 
                 Dim _dtBillDetails As DataTable = (From row In _dtIPBillDetails Skip (Val(hdnSelectedPage.Value) - 1) * size Take size).CopyToDataTable
                 _dtIPBillDetails.Clear()
@@ -880,11 +890,11 @@ Inherits System.Web.UI.Page
                     _message.AppendLine("<input type='hidden' id='hdnIPAdmitDate' value='" & _dr("admitdate") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnIPDisDate' value='" & _dr("DisDate") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnIPBillNo' value='" & _dr("dm_no") & "' />")
-                    _message.AppendLine("<input type='hidden' id='hdnIPDoctor' value='" & _dr("Doc_Name") & "' />")
+                    _message.AppendLine("<input type='hidden' id='hdnIPDoctor' value='" & HttpUtility.HtmlEncode(_dr("Doc_Name")) & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnIPDoCode' value='" & _dr("DO_CODE") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnIPPatientNo' value='" & _dr("pt_no") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnIPSal' value='" & _dr("Sal") & "' />")
-                    _message.AppendLine("<input type='hidden' id='hdnIPName' value='" & _dr("ptc_ptname") & "' />")
+                    _message.AppendLine("<input type='hidden' id='hdnIPName' value='" & HttpUtility.HtmlEncode(_dr("ptc_ptname")) & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnIPGender' value='" & _dr("gender") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnIPAge' value='" & _dr("ptn_yearage") & "' />")
 
@@ -916,21 +926,21 @@ Inherits System.Web.UI.Page
 
                     _message.AppendLine("<td style='width:4%;font-weight:bold;' class='contentval'>" & _dr("dm_no") & "</td>")
 
-                    _message.AppendLine("<td style='width:7%;text-overflow: ellipsis;max-width: 150px;' class='content' title='Dr." & _dr("Doc_Name") & "'>Dr. " & _dr("Doc_Name") & "</td>")
+                    _message.AppendLine("<td style='width:7%;text-overflow: ellipsis;max-width: 150px;' class='content' title='Dr." & HttpUtility.HtmlEncode(_dr("Doc_Name")) & "'>Dr. " & HttpUtility.HtmlEncode(_dr("Doc_Name")) & "</td>")
                     _message.AppendLine("<td style='display:none'>" & _dr("DO_CODE") & "</td>")
 
                     _message.AppendLine("<td style='width:7%;font-weight:bold;' class='content'>" & _dr("pt_no") & "</td>")
                     _message.AppendLine("<td style='display:none'>" & _dr("ip_no") & "</td>")
 
                     _message.AppendLine("<td style='width:5%;display:none' class='content'>" & IIf(_dr("Sal") = ".", "", _dr("Sal")) & "</td>")
-                    _message.AppendLine("<td style='width:10%;font-weight:bold;text-overflow: ellipsis;max-width: 150px;' class='contentval' title=" & _dr("ptc_ptname") & ">" & sImageProfile + " " + IIf(_dr("Sal") = ".", "", _dr("Sal")) + " " + _dr("ptc_ptname"))
+                    _message.AppendLine("<td style='width:10%;font-weight:bold;text-overflow: ellipsis;max-width: 150px;' class='contentval' title='" & HttpUtility.HtmlEncode(_dr("ptc_ptname")) & "'>" & sImageProfile + " " + IIf(_dr("Sal") = ".", "", _dr("Sal")) + " " + HttpUtility.HtmlEncode(_dr("ptc_ptname")))
 
                     _message.AppendLine("</td>")
 
                     _message.AppendLine("<td style='width:5%;display:none' class='content'>" & _dr("gender") & "</td>")
 
                     _message.AppendLine("<td style='width:8%' class='content'>" & _strAge + " " + "/" + " " + _dr("gender") & "</td>")
-                    _message.AppendLine("<td style='width:5%;text-overflow: ellipsis;max-width: 150px;' class='content' title=" + icd + ">" & icd & "</td>")
+                    _message.AppendLine("<td style='width:5%;text-overflow: ellipsis;max-width: 150px;' class='content' title='" + icd + "'>" & icd & "</td>")
                     _message.AppendLine("<td style='width:2%;display:none'><img id='imgIPRemarksEntry' title='Remarks' src='../img/remarks.png' width='15px' height='15px'/></td>")
                     _message.AppendLine("<td style='display:none'>" & _dr("moduleNo") & "</td>")
                     _message.AppendLine("<td style='display:none'>" & _dr("ins_slno") & "</td>")
@@ -974,9 +984,9 @@ Inherits System.Web.UI.Page
                     ' -------------------Target----Audit--------------'
                     If ((Request("Page")) = "Auditing" Or (Request("Page")) = "SecReview") Then
                         If (_dr("AUDITS") = "N") Then
-                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("moduleNo") & " data-icd=" & icd & " data-topup=" & _dr("Topupbill") & " ></input></td>")
+                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("moduleNo") & " data-icd='" & icd & "' data-topup=" & _dr("Topupbill") & " ></input></td>")
                         Else
-                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("moduleNo") & " data-icd=" & icd & " data-topup=" & _dr("Topupbill") & "  checked ></input></td>")
+                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("moduleNo") & " data-icd='" & icd & "' data-topup=" & _dr("Topupbill") & "  checked ></input></td>")
                         End If
                     End If
 
@@ -1023,9 +1033,9 @@ Inherits System.Web.UI.Page
                     End If
                     Dim Ptype As Object = IIf(IsDBNull(_dr("ptype")) = True, "", _dr("ptype"))
                     If (Ptype = "Vip") Then
-                        _message.AppendLine("<asp:Image runat='server' ID='imgPattype' style='display:normal' width='20px'  ImageUrl='../Img/vip.png'/>")
+                        _message.AppendLine("<img id='imgPattype' style='display:normal' width='20px' src='../Img/vip.png'/>")
                     ElseIf (Ptype = "Vvip") Then
-                        _message.AppendLine("<asp:Image runat='server' ID='imgPattype' style='display:normal' width='20px'  ImageUrl='../Img/vvip.png'/>")
+                        _message.AppendLine("<img id='imgPattype' style='display:normal' width='20px' src='../Img/vvip.png'/>")
                     End If
                     If (IsDBNull(_dr("INS_SLNO")) = False) Then
                         _message.AppendLine(" <img src='../Img/umbrella.png' title='Insured' style='float:left;'>")
@@ -1061,6 +1071,7 @@ Inherits System.Web.UI.Page
         Catch ex As Exception
 
             _genFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message + " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            RunScript("ShowError('Error','Failed to load results');")
         End Try
         Return Status
     End Function

@@ -7,7 +7,7 @@ Public Class SiteTests
         TestDb.Run(Site.DatabaseFile,
             "DELETE FROM OPBILL WHERE date(BILLDATE) = '2001-02-03'; DELETE FROM IPBILL WHERE date(BILLDATE) = '2001-02-03';" +
             "DELETE FROM OPDIAGNOSIS WHERE PT_NO IN ('TP1', 'TP2'); DELETE FROM IPDIAGNOSIS WHERE PT_NO IN ('TP1', 'TP2');" +
-            "INSERT OR REPLACE INTO PATIENT (PT_NO, SAL, PTC_PTNAME, GENDER, AGE) VALUES ('TP1', 'Ms.', 'Tess Test', 'F', 30), ('TP2', 'Mr.', 'Tom Test', 'M', 40);" +
+            "INSERT OR REPLACE INTO PATIENT (PT_NO, SAL, PTC_PTNAME, GENDER, AGE) VALUES ('TP1', 'Ms.', 'Tess O''Test', 'F', 30), ('TP2', 'Mr.', 'Tom Test', 'M', 40);" +
             "INSERT OR REPLACE INTO DOCTOR VALUES ('TD1', 'Testdoc', 'GEN');" +
             "INSERT INTO OPBILL (MODULENO, MODULENAME, CUSTCODE, BILLNO, BILLDATE, BILLAMOUNT, PT_NO, DO_CODE, VSC_SLNO, FIRSTREVIEWDT, FIRSTREVIEWUSER) VALUES " +
             "(900001, 'OPB', 'OPC', 'TB-OP1', '2001-02-03 08:00:00', 100, 'TP1', 'TD1', 'TV1', NULL, NULL), (900002, 'OPB', 'OPC', 'TB-OP2', '2001-02-03 09:00:00', 100, 'TP1', 'TD1', NULL, '2001-02-03 10:00:00', 'rev1')," +
@@ -49,7 +49,9 @@ Public Class SiteTests
         Dim html As String = Search("FirstReview")
 
         Assert.Contains(">TB-OP1</td>", html)
-        Assert.Contains("Ms. Tess Test", html)
+        Assert.Contains("Ms. Tess O&#39;Test", html)
+        Assert.Equal("Tess O'Test", Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(html, "id='hdnOPName' value='([^']*)'").Groups(1).Value))
+        Assert.Equal("Tess O'Test", Net.WebUtility.HtmlDecode(Text.RegularExpressions.Regex.Match(html, "class='contentval' title='([^']*)'").Groups(1).Value))
         Assert.Contains(">T01.1</td>", html)
         Assert.DoesNotContain("TB-OP2", html)
         Assert.DoesNotContain("TB-PK1", html)
@@ -59,8 +61,8 @@ Public Class SiteTests
     Public Sub SecondReview_ListsOnlyFirstReviewedBills_AndShowsTheConfirmButton()
         Dim html As String = Search("SecReview")
 
-        Assert.Contains("data-slno=900002 data-name=OPB data-topup=N data-icd=T02.2>", html)
-        Assert.Contains("data-slno=900003 data-name=OPB data-topup=N data-icd=>", html)
+        Assert.Contains("data-slno=900002 data-name=OPB data-topup=N data-icd='T02.2'>", html)
+        Assert.Contains("data-slno=900003 data-name=OPB data-topup=N data-icd=''>", html)
         Assert.DoesNotContain("TB-OP1", html)
         Assert.Contains("$('#DoctorContentPlaceHolder_btnconfirm').css('display','block');", html)
     End Sub
