@@ -92,8 +92,8 @@ Inherits System.Web.UI.Page
                 Dim topuparr() As String = topup.Split("~")
 
                 If (strUsCode = "") Then
-                    Dim urlLogout1 = System.Web.HttpContext.Current.Request.Url.AbsoluteUri.Replace(System.Web.HttpContext.Current.Request.Url.PathAndQuery, "") + System.Web.HttpContext.Current.Request.ApplicationPath + "/Login.aspx?Logout=1"
-                    System.Web.HttpContext.Current.Response.Redirect(urlLogout1)
+                    Dim urlLogout = System.Web.HttpContext.Current.Request.Url.AbsoluteUri.Replace(System.Web.HttpContext.Current.Request.Url.PathAndQuery, "") + System.Web.HttpContext.Current.Request.ApplicationPath + "/Login.aspx?Logout=1"
+                    System.Web.HttpContext.Current.Response.Redirect(urlLogout)
                 End If
                 For i = 0 To slnoarr.Length - 2
                     status = False
@@ -134,8 +134,8 @@ Inherits System.Web.UI.Page
             Dim ModuleNo() As String
             Dim topup As String = paramData("topup").Trim()
             Dim topuparr() As String = topup.Split("~")
-            Dim icdArr As String = paramData("icd").Trim()
-            Dim icd() As String = icdArr.Split("~")
+            Dim icd As String = paramData("icd").Trim()
+            Dim icdarr() As String = icd.Split("~")
             If (paramData("OPIP").Trim() = "OP") Then 'op
                 Dim Module_ As String = paramData("module").Trim()
                 Dim ModuleArr() As String = Module_.Split("~")
@@ -146,7 +146,7 @@ Inherits System.Web.UI.Page
                 End If
                 For i = 0 To slnoarr.Length - 2
                     status = False
-                    If (icd(i) <> "") Then
+                    If (icdarr(i) <> "") Then
                         status = _DiagnoLinkBLL.SaveConfirmReview(ModuleArr(i), slnoarr(i), strPage, "OP", topuparr(i), strUsCode)
                         allSaved = allSaved And status
                     Else
@@ -171,7 +171,7 @@ Inherits System.Web.UI.Page
                 End If
                 For i = 0 To slnoarr.Length - 2
                     status = False
-                    If (icd(i) <> "") Then
+                    If (icdarr(i) <> "") Then
                         status = _DiagnoLinkBLL.SaveConfirmReview(ModuleArr(i), slnoarr(i), strPage, "PBL", topuparr(i), strUsCode)
                         allSaved = allSaved And status
                     Else
@@ -189,12 +189,12 @@ Inherits System.Web.UI.Page
                 Dim strUsCode As String = CurrentUserCode()
 
                 If (strUsCode = "") Then
-                    Dim urlLogout1 = System.Web.HttpContext.Current.Request.Url.AbsoluteUri.Replace(System.Web.HttpContext.Current.Request.Url.PathAndQuery, "") + System.Web.HttpContext.Current.Request.ApplicationPath + "/Login.aspx?Logout=1"
-                    System.Web.HttpContext.Current.Response.Redirect(urlLogout1)
+                    Dim urlLogout = System.Web.HttpContext.Current.Request.Url.AbsoluteUri.Replace(System.Web.HttpContext.Current.Request.Url.PathAndQuery, "") + System.Web.HttpContext.Current.Request.ApplicationPath + "/Login.aspx?Logout=1"
+                    System.Web.HttpContext.Current.Response.Redirect(urlLogout)
                 End If
                 For i = 0 To slnoarr.Length - 2
                     status = False
-                    If (icd(i) <> "") Then
+                    If (icdarr(i) <> "") Then
                         status = _DiagnoLinkBLL.SaveConfirmReview("", slnoarr(i), strPage, "IP", topuparr(i), strUsCode)
                         allSaved = allSaved And status
                     Else
@@ -298,8 +298,8 @@ Inherits System.Web.UI.Page
 
 
             If (hdn_pt_no.Value <> "") Then
-                Dim PatientId As New Cylaza.Mediware.CAS.Domain.PatientBLL
-                PatientNo = PatientId.PatientNumberConvert(hdn_pt_no.Value.Trim())
+                Dim _PatientBLL As New Cylaza.Mediware.CAS.Domain.PatientBLL
+                PatientNo = _PatientBLL.PatientNumberConvert(hdn_pt_no.Value.Trim())
             End If
             If (hdn_billno.Value <> "") Then
                 BillNo = hdn_billno.Value
@@ -427,7 +427,7 @@ Inherits System.Web.UI.Page
 
                     Dim sImageProfile As String = ""
                     Dim _strAge As String = ""
-                    Dim icd1 As String = ""
+                    Dim icd As String = ""
 
                     If (IsDBNull(_dr("PATIENTPHOTO"))) Then
                         sImageProfile = "<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>"
@@ -456,16 +456,16 @@ Inherits System.Web.UI.Page
                     _message.AppendLine("<input type='hidden' id='hdnOPGender' value='" & _dr("GENDER") & "' />")
                     _message.AppendLine("<input type='hidden' id='hdnOPAge' value='" & _dr("AGE") & "' />")
 
-                    Dim vscSlno As Object = IIf(IsDBNull(_dr("PT_NO")) = True, "", _dr("PT_NO"))
+                    Dim ptNo As Object = IIf(IsDBNull(_dr("PT_NO")) = True, "", _dr("PT_NO"))
                     Dim doCode As Object = IIf(IsDBNull(_dr("DO_CODE")) = True, "", _dr("DO_CODE"))
                     Dim modNo As Object = IIf(IsDBNull(_dr("MODULENO")) = True, "", _dr("MODULENO"))
                     Dim moduleName1 As Object = IIf(IsDBNull(_dr("moduleName")) = True, "", _dr("moduleName"))
                     Dim billNoObj As Object = IIf(IsDBNull(_dr("BILLNO")) = True, "", _dr("BILLNO"))
-                    Dim Vsl_No As Object = IIf(IsDBNull(_dr("VSC_SLNO")) = True, "", _dr("VSC_SLNO"))
+                    Dim visitNo As Object = IIf(IsDBNull(_dr("VSC_SLNO")) = True, "", _dr("VSC_SLNO"))
                     If (IsDBNull(_dr("VSC_SLNO")) = False) Then
-                        icd1 = _DiagnoLinkBLL.GetDiagnosisIPOP("OP", "", Vsl_No, vscSlno, doCode, "", "", "")
+                        icd = _DiagnoLinkBLL.GetDiagnosisIPOP("OP", "", visitNo, ptNo, doCode, "", "", "")
                     Else
-                        icd1 = _DiagnoLinkBLL.GetDiagnosisIPOP("OP", "", "", vscSlno, doCode, modNo, moduleName1, billNoObj)
+                        icd = _DiagnoLinkBLL.GetDiagnosisIPOP("OP", "", "", ptNo, doCode, modNo, moduleName1, billNoObj)
                     End If
                     _message.AppendLine("<input type='hidden' id='hdnOPICD' value='" & _dr("ICD_MARKED") & "' />")
 
@@ -513,7 +513,7 @@ Inherits System.Web.UI.Page
 
                     _message.AppendLine("<td style='width:0%;display:none' class='content'>" & _dr("GENDER") & "</td>")
                     _message.AppendLine("<td style='width:6%' class='content'>" & _strAge + " " + "/" + " " + _dr("GENDER") & "</td>")
-                    _message.AppendLine("<td style='width:8%;padding-left:3px;text-overflow: ellipsis;max-width: 150px;' class='content' title='" + icd1 + "'>" & icd1 & "</td>")
+                    _message.AppendLine("<td style='width:8%;padding-left:3px;text-overflow: ellipsis;max-width: 150px;' class='content' title='" + icd + "'>" & icd & "</td>")
                     _message.AppendLine("<td style='width:5%' class='content'>" & _dr("MODULE") & "</td>")
                     _message.AppendLine("<td style='width:3%;display:none'><img id='imgOPRemarksEntry' title='Remarks' src='../img/remarks.png' width='15px' height='15px'/></td>")
 
@@ -567,11 +567,11 @@ Inherits System.Web.UI.Page
                         'TopUpbill is availble just display topup remarks time
                         If (IsDBNull(_dr("SECREVIEWDT")) = False) Then
                             If (_dr("TOPUPBILL") = "Y") Then
-                                Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("TPUPSECREVIEWDT")) = True, "", _dr("TPUPSECREVIEWDT"))
-                                _message.AppendLine("<td style='width:5%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
+                                Dim Date2ndReviewDate As Date = IIf(IsDBNull(_dr("TPUPSECREVIEWDT")) = True, "", _dr("TPUPSECREVIEWDT"))
+                                _message.AppendLine("<td style='width:5%' class='content'>" + Date2ndReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                             Else
-                                Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("SECREVIEWDT")) = True, "", _dr("SECREVIEWDT"))
-                                _message.AppendLine("<td style='width:5%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
+                                Dim Date2ndReviewDate As Date = IIf(IsDBNull(_dr("SECREVIEWDT")) = True, "", _dr("SECREVIEWDT"))
+                                _message.AppendLine("<td style='width:5%' class='content'>" + Date2ndReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                             End If
                         Else
                             _message.AppendLine("<td style='width:5%' class='content'></td>")
@@ -587,9 +587,9 @@ Inherits System.Web.UI.Page
                     ' -------------------Target----Audit--------------'
                     If ((Request("Page")) = "Auditing" Or (Request("Page")) = "SecReview") Then
                         If (_dr("AUDITS") = "N") Then
-                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("MODULENO") & " data-name=" & _dr("moduleName") & " data-topup=" & _dr("TOPUPBILL") & " data-icd='" & icd1 & "'></input></td>")
+                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("MODULENO") & " data-name=" & _dr("moduleName") & " data-topup=" & _dr("TOPUPBILL") & " data-icd='" & icd & "'></input></td>")
                         Else
-                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("MODULENO") & " data-name=" & _dr("moduleName") & " data-topup=" & _dr("TOPUPBILL") & " data-icd='" & icd1 & "' checked ></input></td>")
+                            _message.AppendLine("<td style='width:5%' class='content'><input type='checkbox' id='chkAudit' data-slno=" & _dr("MODULENO") & " data-name=" & _dr("moduleName") & " data-topup=" & _dr("TOPUPBILL") & " data-icd='" & icd & "' checked ></input></td>")
                         End If
 
 
@@ -734,8 +734,8 @@ Inherits System.Web.UI.Page
             End If
 
             If (hdn_pt_no.Value <> "") Then
-                Dim PatientId As New Cylaza.Mediware.CAS.Domain.PatientBLL
-                PatientNo = PatientId.PatientNumberConvert(hdn_pt_no.Value.Trim())
+                Dim _PatientBLL As New Cylaza.Mediware.CAS.Domain.PatientBLL
+                PatientNo = _PatientBLL.PatientNumberConvert(hdn_pt_no.Value.Trim())
             End If
 
             If chkzerobills.Checked = True Then
@@ -974,8 +974,8 @@ Inherits System.Web.UI.Page
                         ' -------------------Target----2st reviewdate--------------'
                         'TopUpbill is availble just display topup remarks time
                         If (IsDBNull(_dr("SECREVIEWDT")) = False) Then
-                            Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("SECREVIEWDT")) = True, "", _dr("SECREVIEWDT"))
-                            _message.AppendLine("<td style='width:5%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
+                            Dim Date2ndReviewDate As Date = IIf(IsDBNull(_dr("SECREVIEWDT")) = True, "", _dr("SECREVIEWDT"))
+                            _message.AppendLine("<td style='width:5%' class='content'>" + Date2ndReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                         Else
                             _message.AppendLine("<td style='width:5%' class='content'></td>")
                         End If
@@ -1207,8 +1207,8 @@ Inherits System.Web.UI.Page
                 topup = "N"
             End If
             If (hdnuscode.Value = "") Then
-                Dim urlLogout1 = System.Web.HttpContext.Current.Request.Url.AbsoluteUri.Replace(System.Web.HttpContext.Current.Request.Url.PathAndQuery, "") + System.Web.HttpContext.Current.Request.ApplicationPath + "/Login.aspx?Logout=1"
-                System.Web.HttpContext.Current.Response.Redirect(urlLogout1)
+                Dim urlLogout = System.Web.HttpContext.Current.Request.Url.AbsoluteUri.Replace(System.Web.HttpContext.Current.Request.Url.PathAndQuery, "") + System.Web.HttpContext.Current.Request.ApplicationPath + "/Login.aspx?Logout=1"
+                System.Web.HttpContext.Current.Response.Redirect(urlLogout)
             End If
             Dim blnSaved As Boolean = _DiagnoLinkBLL.SaveConfirmReview(ModuleName, ModuleNo, Page, OpIpStatus, topup, hdnuscode.Value)
             If blnSaved = True Then
