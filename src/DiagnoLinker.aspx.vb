@@ -34,10 +34,8 @@ Inherits System.Web.UI.Page
     End Function
     <System.Web.Services.WebMethod(EnableSession:=True)>
     Public Shared Function SaveAudit(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim _OPBillDao As New Cylaza.Mediware.CAS.Domain.OutPatientBLL
         Dim status As Boolean = Nothing
         Dim allSaved As Boolean = True
-        Dim _genFun As New GenFunction
         Dim _DiagnoLinkBLL As New Cylaza.Mediware.CAS.Domain.DiagnoLinkBLL
         Try
             Dim Slno As String = ""
@@ -54,7 +52,6 @@ Inherits System.Web.UI.Page
                     System.Web.HttpContext.Current.Response.Redirect(urlLogout)
                 End If
                 For i = 0 To slnoarr.Length - 2
-                    status = False
                     status = _DiagnoLinkBLL.SaveAudit(slnoarr(i), "OP", ModuleArr(i), topuparr(i), strUsCode)
                     allSaved = allSaved And status
                 Next
@@ -76,7 +73,6 @@ Inherits System.Web.UI.Page
                     System.Web.HttpContext.Current.Response.Redirect(urlLogout)
                 End If
                 For i = 0 To slnoarr.Length - 2
-                    status = False
                     status = _DiagnoLinkBLL.SaveAudit(slnoarr(i), "PBL", ModuleArr(i), topuparr(i), strUsCode)
                     allSaved = allSaved And status
                 Next
@@ -96,7 +92,6 @@ Inherits System.Web.UI.Page
                     System.Web.HttpContext.Current.Response.Redirect(urlLogout)
                 End If
                 For i = 0 To slnoarr.Length - 2
-                    status = False
                     status = _DiagnoLinkBLL.SaveAudit(slnoarr(i), "IP", "", topuparr(i), strUsCode)
                     allSaved = allSaved And status
                 Next
@@ -114,24 +109,17 @@ Inherits System.Web.UI.Page
     End Function
     <System.Web.Services.WebMethod(EnableSession:=True)>
     Public Shared Function SaveReview(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim _OPBillDao As New Cylaza.Mediware.CAS.Domain.OutPatientBLL
         Dim status As Boolean = Nothing
         Dim allSaved As Boolean = True
-        Dim _genFun As New GenFunction
         Dim _DiagnoLinkBLL As New Cylaza.Mediware.CAS.Domain.DiagnoLinkBLL
-        Dim _DiagnosisBLL As New Cylaza.Mediware.CAS.Domain.DiagnosisBLL
-        Dim _DischargeDiagnosisBLL As New Cylaza.Mediware.CAS.Domain.DischargeDiagnosisBLL
-        Dim _OpConsultDto As New Cylaza.Mediware.CAS.Core.OpConsultDto
         Try
 
-            Dim strModuleName() As String
             Dim strPage As String
             Dim strAllMarked As String = ""
             Dim Slno As String = ""
             Slno = paramData("slno").Trim()
             Dim slnoarr() As String = Slno.Split("~")
             strPage = "SecReview"
-            Dim ModuleNo() As String
             Dim topup As String = paramData("topup").Trim()
             Dim topuparr() As String = topup.Split("~")
             Dim icd As String = paramData("icd").Trim()
@@ -251,15 +239,9 @@ Inherits System.Web.UI.Page
         Dim PatientNo As String
         Dim TopUpBill As String
         Dim Status As Boolean
-        Dim strall As String
         Dim srl As Integer = 0
-        _hospitalSettingsDto = New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
-        _SettingsBLL = New Cylaza.Mediware.CAS.Domain.SettingsBLL
         hdnNoResult.Value = ""
-        strall = ""
-        Dim visitsno As String
         Dim Finalized As String = "N"
-        visitsno = ""
         BillNo = ""
         TopUpBill = ""
         CustCode = ""
@@ -422,7 +404,6 @@ Inherits System.Web.UI.Page
                     Dim modulename As String = IIf(IsDBNull(_dr("moduleName")) = True, "", _dr("moduleName"))
                     Dim MODULENO As String = IIf(IsDBNull(_dr("MODULENO")) = True, "", _dr("MODULENO"))
 
-                    Dim Status1 As Object = IIf(IsDBNull(_dr("status")) = True, "", _dr("status"))
                     _dr("SerialNo") = srl
 
                     Dim sImageProfile As String = ""
@@ -458,14 +439,12 @@ Inherits System.Web.UI.Page
 
                     Dim ptNo As Object = IIf(IsDBNull(_dr("PT_NO")) = True, "", _dr("PT_NO"))
                     Dim doCode As Object = IIf(IsDBNull(_dr("DO_CODE")) = True, "", _dr("DO_CODE"))
-                    Dim modNo As Object = IIf(IsDBNull(_dr("MODULENO")) = True, "", _dr("MODULENO"))
-                    Dim moduleName1 As Object = IIf(IsDBNull(_dr("moduleName")) = True, "", _dr("moduleName"))
                     Dim billNoObj As Object = IIf(IsDBNull(_dr("BILLNO")) = True, "", _dr("BILLNO"))
                     Dim visitNo As Object = IIf(IsDBNull(_dr("VSC_SLNO")) = True, "", _dr("VSC_SLNO"))
                     If (IsDBNull(_dr("VSC_SLNO")) = False) Then
                         icd = _DiagnoLinkBLL.GetDiagnosisIPOP("OP", "", visitNo, ptNo, doCode, "", "", "")
                     Else
-                        icd = _DiagnoLinkBLL.GetDiagnosisIPOP("OP", "", "", ptNo, doCode, modNo, moduleName1, billNoObj)
+                        icd = _DiagnoLinkBLL.GetDiagnosisIPOP("OP", "", "", ptNo, doCode, MODULENO, modulename, billNoObj)
                     End If
                     _message.AppendLine("<input type='hidden' id='hdnOPICD' value='" & _dr("ICD_MARKED") & "' />")
 
@@ -484,7 +463,7 @@ Inherits System.Web.UI.Page
 
                     If (IsDBNull(_dr("BILLDATE")) = False) Then
                         Dim _dtBillDate As Date
-                        Dim blnfrom As Boolean = _genFun.ConvertToDate(_dr("BILLDATE"), _dtBillDate, "dd/MM/yyyy hh:mm:ss tt")
+                        _genFun.ConvertToDate(_dr("BILLDATE"), _dtBillDate, "dd/MM/yyyy hh:mm:ss tt")
                         _message.AppendLine("<td style='width:8%' class='content'>" + _genFun.GetDateString(_dtBillDate, "dd/MM/yyyy") + "</td>")
                     Else
                         _message.AppendLine("<td style='width:8%' class='content'></td>")
@@ -598,7 +577,6 @@ Inherits System.Web.UI.Page
 
                     _message.AppendLine("<td style='width:5%'>")
 
-                    Dim dt_remarksDetails As New DataTable
                     Dim dt_remarksDetails_Lab As New DataTable
                     Dim dt_remarksDetails_Rad As New DataTable
                     Dim dt_remarksDetails_Pro As New DataTable
@@ -694,15 +672,9 @@ Inherits System.Web.UI.Page
         Dim PatientNo As String
         Dim TopUpBill As String
         Dim Status As Boolean
-        Dim strall As String
         Dim srl As Integer = 0
-        _hospitalSettingsDto = New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
-        _SettingsBLL = New Cylaza.Mediware.CAS.Domain.SettingsBLL
         hdnNoResult.Value = ""
-        strall = ""
-        Dim type As String
         Dim Finalized As String = "N"
-        type = ""
         BillNo = ""
         TopUpBill = ""
         PatientNo = ""
@@ -863,7 +835,6 @@ Inherits System.Web.UI.Page
 
                 For Each _dr In _dtIPBillDetails.Rows
                     Dim MODULENO As String = _dr("moduleNo")
-                    Dim Status1 As Object = _dr("Status")
                     _dr("SerialNo") = srl
                     Dim admitdate As String = _dr("admitdate")
                     Dim DisDate As String = _dr("DisDate")
@@ -993,7 +964,6 @@ Inherits System.Web.UI.Page
 
                     _message.AppendLine("<td style='width:7%'>")
 
-                    Dim dt_remarksDetails As New DataTable
                     Dim dt_remarksDetails_Lab As New DataTable
                     Dim dt_remarksDetails_Rad As New DataTable
                     Dim dt_remarksDetails_Pro As New DataTable
@@ -1151,13 +1121,11 @@ Inherits System.Web.UI.Page
 
     Private Sub SaveConfirmReview()
         Dim _DiagnoLinkBLL As New Cylaza.Mediware.CAS.Domain.DiagnoLinkBLL
-        Dim dt_remarksitem As New DataTable
         Dim _DiagnosisBLL As New Cylaza.Mediware.CAS.Domain.DiagnosisBLL
         Dim _DischargeDiagnosisBLL As New Cylaza.Mediware.CAS.Domain.DischargeDiagnosisBLL
         Dim dt_diagnosis As New DataTable
         Dim _OpConsultDto As New Cylaza.Mediware.CAS.Core.OpConsultDto
         Dim dt_Icdmarking As New DataTable
-        Dim dt_ProClass As New DataTable
         Dim status As Integer = 0
         Try
             Dim ModuleName As String = Request("Module").ToString()
