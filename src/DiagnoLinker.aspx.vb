@@ -477,7 +477,7 @@ Inherits System.Web.UI.Page
                     _message.AppendLine("<td style='display:none'>" & _dr("VSC_SLNO") & "</td>")
 
                     If (IsDBNull(_dr("VSD_DATE")) = False) Then
-                        Dim visitDate As Date = IIf(IsDBNull(_dr("VSD_DATE")) = True, "", _dr("VSD_DATE"))
+                        Dim visitDate As Date = _dr("VSD_DATE")
                         _message.AppendLine("<td style='display:none'>" + visitDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                     Else
                         _message.AppendLine("<td style='display:none'></td>")
@@ -508,7 +508,7 @@ Inherits System.Web.UI.Page
                                 Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("TPUPFIRSTREVIEWDT")) = True, "", _dr("TPUPFIRSTREVIEWDT"))
                                 _message.AppendLine("<td style='width:5%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                             Else
-                                Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("FIRSTREVIEWDT")) = True, "", _dr("FIRSTREVIEWDT"))
+                                Dim Date1stReviewDate As Date = _dr("FIRSTREVIEWDT")
                                 _message.AppendLine("<td style='width:5%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                             End If
                         Else
@@ -530,7 +530,7 @@ Inherits System.Web.UI.Page
                                 Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("TPUPFIRSTREVIEWDT")) = True, "", _dr("TPUPFIRSTREVIEWDT"))
                                 _message.AppendLine("<td style='width:5%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                             Else
-                                Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("FIRSTREVIEWDT")) = True, "", _dr("FIRSTREVIEWDT"))
+                                Dim Date1stReviewDate As Date = _dr("FIRSTREVIEWDT")
                                 _message.AppendLine("<td style='width:5%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                             End If
                         Else
@@ -549,7 +549,7 @@ Inherits System.Web.UI.Page
                                 Dim Date2ndReviewDate As Date = IIf(IsDBNull(_dr("TPUPSECREVIEWDT")) = True, "", _dr("TPUPSECREVIEWDT"))
                                 _message.AppendLine("<td style='width:5%' class='content'>" + Date2ndReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                             Else
-                                Dim Date2ndReviewDate As Date = IIf(IsDBNull(_dr("SECREVIEWDT")) = True, "", _dr("SECREVIEWDT"))
+                                Dim Date2ndReviewDate As Date = _dr("SECREVIEWDT")
                                 _message.AppendLine("<td style='width:5%' class='content'>" + Date2ndReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                             End If
                         Else
@@ -924,7 +924,7 @@ Inherits System.Web.UI.Page
                         ' -------------------Target----1st reviewdate--------------'
                         'TopUpbill is availble just display topup remarks time
                         If (IsDBNull(_dr("FIRSTREVIEWDT")) = False) Then
-                            Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("FIRSTREVIEWDT")) = True, "", _dr("FIRSTREVIEWDT"))
+                            Dim Date1stReviewDate As Date = _dr("FIRSTREVIEWDT")
                             _message.AppendLine("<td style='width:8%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                         Else
                             _message.AppendLine("<td style='width:8%' class='content'></td>")
@@ -936,7 +936,7 @@ Inherits System.Web.UI.Page
                         ' -------------------Target----1st reviewdate--------------'
                         'TopUpbill is availble just display topup remarks time
                         If (IsDBNull(_dr("FIRSTREVIEWDT")) = False) Then
-                            Dim Date1stReviewDate As Date = IIf(IsDBNull(_dr("FIRSTREVIEWDT")) = True, "", _dr("FIRSTREVIEWDT"))
+                            Dim Date1stReviewDate As Date = _dr("FIRSTREVIEWDT")
                             _message.AppendLine("<td style='width:5%' class='content'>" + Date1stReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                         Else
                             _message.AppendLine("<td style='width:5%' class='content'></td>")
@@ -945,7 +945,7 @@ Inherits System.Web.UI.Page
                         ' -------------------Target----2st reviewdate--------------'
                         'TopUpbill is availble just display topup remarks time
                         If (IsDBNull(_dr("SECREVIEWDT")) = False) Then
-                            Dim Date2ndReviewDate As Date = IIf(IsDBNull(_dr("SECREVIEWDT")) = True, "", _dr("SECREVIEWDT"))
+                            Dim Date2ndReviewDate As Date = _dr("SECREVIEWDT")
                             _message.AppendLine("<td style='width:5%' class='content'>" + Date2ndReviewDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) + "</td>")
                         Else
                             _message.AppendLine("<td style='width:5%' class='content'></td>")
